@@ -237,6 +237,7 @@ Partial Class Form1
         ' 
         ToolStripMenuItem1.Name = "ToolStripMenuItem1"
         ToolStripMenuItem1.Size = New Size(14, 24)
+        ToolStripMenuItem1.Text = "Cheats"
         ' 
         ' AboutToolStripMenuItem
         ' 
@@ -247,7 +248,7 @@ Partial Class Form1
         ' Form1
         ' 
         AutoScaleDimensions = New SizeF(8F, 20F)
-        AutoScaleMode = AutoScaleMode.Font
+        AutoScaleMode = AutoScaleMode.None
         ClientSize = New Size(1176, 658)
         Controls.Add(GroupBoxDataSize)
         Controls.Add(LabelByteInfo)

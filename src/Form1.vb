@@ -21,6 +21,8 @@ Public Class Form1
     Private listContextMenu As New ContextMenuStrip()
     Private selectedRowIndex As Integer = 0
     Private selectedColIndex As Integer = 1
+    ''' <summary>The cheat list that CheatEntryForm edits.</summary>
+    Private cheats As New List(Of CheatCode)
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Lets Ctrl+G reach Form1_KeyDown even while the grid or another control has focus.
         Me.KeyPreview = True
@@ -151,6 +153,9 @@ Public Class Form1
                 If rowIndex >= 0 AndAlso rowIndex < TOTAL_ROWS Then
                     ' Scrolls so the target row has up to two rows of context above it.
                     DataGridViewHex.FirstDisplayedScrollingRowIndex = Math.Max(0, rowIndex - 2)
+                    ' Mono's grid does not scroll on FirstDisplayedScrollingRowIndex; a current cell out of
+                    ' view is scrolled into it on both.
+                    DataGridViewHex.CurrentCell = DataGridViewHex.Rows(rowIndex).Cells(colIndex)
                     DataGridViewHex.ClearSelection()
                     DataGridViewHex.Rows(rowIndex).Cells(colIndex).Selected = True
                 End If
@@ -538,6 +543,7 @@ Public Class Form1
         ' Scroll the DataGridView to the row index and select/highlight that exact cell!
         If rowIndex >= 0 AndAlso rowIndex < TOTAL_ROWS Then
             DataGridViewHex.FirstDisplayedScrollingRowIndex = Math.Max(0, rowIndex - 2)
+            DataGridViewHex.CurrentCell = DataGridViewHex.Rows(rowIndex).Cells(colIndex)
             DataGridViewHex.ClearSelection()
             DataGridViewHex.Rows(rowIndex).Cells(colIndex).Selected = True
         End If
@@ -554,12 +560,18 @@ Public Class Form1
         End If
     End Sub
     Private Sub TimerRefresh_Tick(sender As Object, e As EventArgs) Handles TimerRefresh.Tick
+        ' The first row shown is the one just below the column headers. Mono's
+        ' FirstDisplayedScrollingRowIndex does not follow the scroll bar, so it is not read.
+        Dim firstVisibleRow As Integer = DataGridViewHex.HitTest(1, DataGridViewHex.ColumnHeadersHeight + 1).RowIndex
         ' Skips re-entrant ticks, and skips ticks while the grid has no displayed rows (index -1).
-        If isUpdatingGrid OrElse DataGridViewHex.FirstDisplayedScrollingRowIndex < 0 Then Return
+        If isUpdatingGrid OrElse firstVisibleRow < 0 Then Return
         isUpdatingGrid = True
         ' Reapply any frozen cheat values so they persist even if the game code writes to them
         searcher.ApplyFreezes()
-        Dim firstVisibleRow As Integer = DataGridViewHex.FirstDisplayedScrollingRowIndex
+        ' Enabled cheats are forced the same way on every refresh.
+        For Each cheat In cheats.Where(Function(c) c.IsEnabled)
+            mem.WriteWRAMBytes(cheat.Address, cheat.Value)
+        Next
         ' The +1 covers a partly visible last row. The cap stops at the grid end: with first row
         ' 8190 and 20 rows displayed, min(21, 2) = 2.
         Dim rowCount As Integer = Math.Min(DataGridViewHex.DisplayedRowCount(True) + 1, TOTAL_ROWS - firstVisibleRow)
@@ -644,6 +656,13 @@ Public Class Form1
                 searcher.FrozenAddresses(offset) = bVal
             End If
         End If
+    End Sub
+
+    Private Sub ToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem1.Click
+        Using editor As New CheatEntryForm(cheats)
+            ' Cancel leaves the list as it was.
+            If editor.ShowDialog(Me) = DialogResult.OK Then cheats = editor.GetUpdatedCheats()
+        End Using
     End Sub
 
     Private Sub AboutToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles AboutToolStripMenuItem.Click
