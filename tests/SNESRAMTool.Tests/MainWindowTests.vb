@@ -18,8 +18,11 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
-    Public Sub AttachWithNoEmulatorAndAboutShowTheirMessages()
+    Public Sub ScansBeforeAttachAndAttachWithNoEmulatorAndAboutShowTheirMessages()
         Using form = ShownForm1()
+            For Each button In {form.ButtonFirstScan, form.ButtonUnknownValue, form.ButtonNextScan, form.ButtonGreaterThan, form.ButtonLessThan}
+                Assert.Equal("Not Connected: Please attach to Snes9x first!", Assert.Single(Modals(Sub() button.PerformClick())))
+            Next
             form.ComboBoxProcesses.SelectedIndex = form.ComboBoxProcesses.Items.Add("no-such-emulator.exe")
             Dim seen = Modals(Sub() form.ButtonAttach.PerformClick())
             Assert.StartsWith("Attach Error: Could not attach to process 'no-such-emulator'", Assert.Single(seen))

@@ -38,7 +38,7 @@ Public Module Ui
                 For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso Not handled.Contains(x)).ToList()
                     handled.Add(f)
                     Dim message = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                    seen.Add(f.Text & ": " & If(message?.GetValue(f), String.Join(" ", f.Controls.OfType(Of Label)().Select(Function(l) l.Text))))
+                    seen.Add(f.Text & ": " & If(message?.GetValue(f), String.Join(" ", f.Controls.Cast(Of Control)().Where(Function(c) TypeOf c Is Label OrElse TypeOf c Is TextBox).Select(Function(c) c.Text))))
                     Dim index As Integer = seen.Count - 1
                     If index < answers.Length Then answers(index)(f) Else f.Close()
                 Next
