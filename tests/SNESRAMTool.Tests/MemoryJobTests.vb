@@ -1,17 +1,4 @@
 Public Class MemoryJobTests
-    Private Shared Function AttachedForm1() As Form1
-        Dim form = ShownForm1()
-        form.ButtonRefreshProcs.PerformClick()
-        Assert.Equal("snes9x-x64.exe", form.ComboBoxProcesses.SelectedItem)
-        Assert.Empty(Modals(Sub() form.ButtonAttach.PerformClick()))
-        Pump(300)
-        Return form
-    End Function
-
-    Private Shared Function Cell(form As Form1, offset As Integer) As DataGridViewCell
-        Return form.DataGridViewHex.Rows(offset \ 16).Cells(offset Mod 16 + 1)
-    End Function
-
     ''' <summary>Types text into a byte's cell as a user does, and ends the edit.</summary>
     Private Shared Sub Type(form As Form1, offset As Integer, text As String)
         form.DataGridViewHex.CurrentCell = Cell(form, offset)
@@ -92,7 +79,7 @@ Public Class MemoryJobTests
             list.SelectedIndex = 2
             Raise(list, "OnDoubleClick", EventArgs.Empty)
             Assert.True(Cell(form, second).Selected)
-            Dim shown As Integer = form.DataGridViewHex.HitTest(1, form.DataGridViewHex.ColumnHeadersHeight + 1).RowIndex
+            Dim shown As Integer = FirstShownRow(form.DataGridViewHex)
             Assert.InRange(second \ 16, shown, shown + form.DataGridViewHex.DisplayedRowCount(False) - 1)
             list.ContextMenuStrip.Items(0).PerformClick()
             Assert.Equal(MemorySearcher.OffsetToSnesAddress(second), Clipboard.GetText())

@@ -71,6 +71,24 @@ Public Module Ui
         Pump(100)
         Return form
     End Function
+
+    Public Function AttachedForm1() As Form1
+        Dim form = ShownForm1()
+        form.ButtonRefreshProcs.PerformClick()
+        Assert.Equal("snes9x-x64.exe", form.ComboBoxProcesses.SelectedItem)
+        Assert.Empty(Modals(Sub() form.ButtonAttach.PerformClick()))
+        Pump(300)
+        Return form
+    End Function
+
+    Public Function Cell(form As Form1, offset As Integer) As DataGridViewCell
+        Return form.DataGridViewHex.Rows(offset \ 16).Cells(offset Mod 16 + 1)
+    End Function
+
+    ''' <summary>The first row shown below the column headers.</summary>
+    Public Function FirstShownRow(grid As DataGridView) As Integer
+        Return grid.HitTest(1, grid.ColumnHeadersHeight + 1).RowIndex
+    End Function
 End Module
 
 ''' <summary>Starts the emulator stand-in from stubs/ and stops it; Probe reads and writes its work RAM.</summary>
