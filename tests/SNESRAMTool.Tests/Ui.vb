@@ -25,17 +25,19 @@ Public Module Ui
         Return CType(owner.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(owner), T)
     End Function
 
+    ''' <summary>The modal windows answered so far, by this call or by one it runs inside.</summary>
+    Private ReadOnly handled As New HashSet(Of Form)
+
     ''' <summary>
     ''' Runs a step and gives each modal window it opens, in turn, the next answer (a window with
     ''' no answer left is closed). Returns each window's caption and message.
     ''' </summary>
     Public Function Modals(stepAction As Action, ParamArray answers() As Action(Of Form)) As List(Of String)
         Dim seen As New List(Of String)
-        Dim handled As New HashSet(Of Form)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
             Sub()
-                For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso Not handled.Contains(x)).ToList()
+                For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not handled.Contains(x)).ToList()
                     handled.Add(f)
                     Dim message = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
                     seen.Add(f.Text & ": " & If(message?.GetValue(f), String.Join(" ", f.Controls.Cast(Of Control)().Where(Function(c) TypeOf c Is Label OrElse TypeOf c Is TextBox).Select(Function(c) c.Text))))
