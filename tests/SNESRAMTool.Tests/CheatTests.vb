@@ -3,6 +3,10 @@ Public Class CheatTests
         Return editor.Controls.OfType(Of TextBox)()(index)
     End Function
 
+    Private Shared Function CheatList(editor As Form) As ListView
+        Return editor.Controls.OfType(Of ListView)().Single()
+    End Function
+
     Private Shared Function Press(editor As Form, caption As String, ParamArray answers() As Action(Of Form)) As List(Of String)
         Return Modals(Sub() editor.Controls.OfType(Of Button)().First(Function(b) b.Text = caption).PerformClick(), answers)
     End Function
@@ -14,7 +18,7 @@ Public Class CheatTests
     End Function
 
     Private Shared Function Rows(editor As Form) As String()
-        Return editor.Controls.OfType(Of ListView)().Single().Items.Cast(Of ListViewItem)().
+        Return CheatList(editor).Items.Cast(Of ListViewItem)().
             Select(Function(i) i.Text & " | " & i.SubItems(1).Text & " | " & i.Checked).ToArray()
     End Function
 
@@ -44,8 +48,7 @@ Public Class CheatTests
         Try
             Using editor As New CheatEntryForm(start)
                 editor.Show()
-                Dim list = editor.Controls.OfType(Of ListView)().Single()
-                list.Items(1).Selected = True
+                CheatList(editor).Items(1).Selected = True
                 Assert.Equal("7E0040 09", Box(editor, 0).Text)
                 Box(editor, 0).Text = "7E0041 0A"
                 Press(editor, "Update")
@@ -60,7 +63,7 @@ Public Class CheatTests
                 Assert.Equal("Import Complete: Successfully imported 2 cheat(s) from .cht file!", Press(editor, "Import Cheats", Enter(file))(1))
                 Assert.Equal({"7E0012 00FF | Lives | True", "7E0041 0A | Time | False"}, Rows(editor))
                 Assert.Equal(&H41, editor.WorkingCheatList(1).Address)
-                editor.Controls.OfType(Of ListView)().Single().Items(0).Selected = True
+                CheatList(editor).Items(0).Selected = True
                 Press(editor, "Delete")
                 Assert.Equal({"7E0041 0A | Time | False"}, Rows(editor))
                 Press(editor, "Remove All", Sub(f) f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Yes").PerformClick())
@@ -79,7 +82,7 @@ Public Class CheatTests
             editCheats(Sub(editor)
                            Add(editor, "7E0300 5A5B")
                            Add(editor, "7E0310 77")
-                           editor.Controls.OfType(Of ListView)().Single().Items(1).Checked = False
+                           CheatList(editor).Items(1).Checked = False
                            Press(editor, "OK")
                        End Sub)
             emulator.Probe.WriteWRAMByte(&H300, 0)
@@ -89,7 +92,7 @@ Public Class CheatTests
 
             editCheats(Sub(editor)
                            Assert.Equal({"7E0300 5A5B |  | True", "7E0310 77 |  | False"}, Rows(editor).Select(Function(r) r.Replace("Untitled Cheat", "")))
-                           editor.Controls.OfType(Of ListView)().Single().Items(0).Checked = False
+                           CheatList(editor).Items(0).Checked = False
                            Press(editor, "OK")
                        End Sub)
             emulator.Probe.WriteWRAMByte(&H300, 0)
@@ -97,7 +100,7 @@ Public Class CheatTests
             Assert.Equal(0, emulator.Probe.ReadWRAM(&H300, 1)(0))
 
             editCheats(Sub(editor)
-                           editor.Controls.OfType(Of ListView)().Single().Items(0).Checked = True
+                           CheatList(editor).Items(0).Checked = True
                            Press(editor, "Cancel")
                        End Sub)
             Pump(300)
