@@ -53,6 +53,7 @@ Public Class CheatEntryForm
         lvCheats.Columns.Add("Description", 290)
 
         AddHandler lvCheats.SelectedIndexChanged, AddressOf OnListSelectionChanged
+        AddHandler lvCheats.ItemChecked, Sub(s, e) WorkingCheatList(e.Item.Index).IsEnabled = e.Item.Checked
 
         Dim btnX As Integer = 490
         Dim btnY As Integer = 12
@@ -210,8 +211,9 @@ Public Class CheatEntryForm
         End If
 
         ' The stored code is rebuilt from the parsed values. BitConverter gives "00-FF" and the
-        ' dashes are removed, so "7e0012-00ff" is saved as "7E0012 00FF".
-        Dim displayCode As String = "7E" & parsedAddr.ToString("X4") & " " & BitConverter.ToString(parsedVal).Replace("-", "")
+        ' dashes are removed, so "7e0012-00ff" is saved as "7E0012 00FF". An offset of &H10000 or
+        ' more keeps the bare form that ParseCodeInput reads back, so "1f000 5" is saved as "1F000 05".
+        Dim displayCode As String = If(parsedAddr < &H10000, "7E" & parsedAddr.ToString("X4"), parsedAddr.ToString("X5")) & " " & BitConverter.ToString(parsedVal).Replace("-", "")
         Dim displayName As String = If(String.IsNullOrWhiteSpace(txtDesc.Text), "Untitled Cheat", txtDesc.Text)
 
         Dim newCheat As New CheatCode()
@@ -237,7 +239,7 @@ Public Class CheatEntryForm
                 Return
             End If
 
-            Dim displayCode As String = "7E" & targetAddr.ToString("X4") & " " & BitConverter.ToString(targetVal).Replace("-", "")
+            Dim displayCode As String = If(targetAddr < &H10000, "7E" & targetAddr.ToString("X4"), targetAddr.ToString("X5")) & " " & BitConverter.ToString(targetVal).Replace("-", "")
 
             Dim idx As Integer = lvCheats.SelectedIndices(0)
             WorkingCheatList(idx).Name = If(String.IsNullOrWhiteSpace(txtDesc.Text), "Untitled Cheat", txtDesc.Text)
@@ -361,7 +363,7 @@ Public Class CheatEntryForm
                                 cheat.Address = parsedAddr
                                 cheat.Value = parsedVal
                                 ' The code string is kept as written in the file, not rebuilt into
-                                ' the "7E" form used by Add and Update.
+                                ' the form used by Add and Update.
                                 WorkingCheatList.Add(cheat)
                                 importedCount += 1
                             End If
@@ -383,7 +385,7 @@ Public Class CheatEntryForm
 
     Private Sub OKClicked(sender As Object, e As EventArgs)
         ' Item i maps to WorkingCheatList(i) because RefreshList adds items in list order.
-        ' Checkbox changes are copied back to IsEnabled only here.
+        ' Checkbox changes are copied back to IsEnabled as they happen, and again here.
         For i As Integer = 0 To lvCheats.Items.Count - 1
             WorkingCheatList(i).IsEnabled = lvCheats.Items(i).Checked
         Next

@@ -389,7 +389,7 @@ Public Class Form1
         ' memory read failed.
         If String.IsNullOrWhiteSpace(scanValStr) Then
             ' If the search value text box is empty, create an unknown snapshot instead
-            Dim snapshotCount As Integer = searcher.FirstScanUnknown()
+            Dim snapshotCount As Integer = searcher.FirstScanUnknown(dataSize)
             If snapshotCount = -1 Then
                 MessageBox.Show("Could not read Snes9x memory! Check that Snes9x is running.", "Read Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 LabelSearchCount.Text = "Scan failed: Invalid memory read"
@@ -419,7 +419,7 @@ Public Class Form1
             MessageBox.Show("Please attach to Snes9x first!", "Not Connected", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
         End If
-        Dim snapCount As Integer = searcher.FirstScanUnknown()
+        Dim snapCount As Integer = searcher.FirstScanUnknown(GetSelectedDataSize())
         If snapCount = -1 Then
             MessageBox.Show("Could not read Snes9x memory! Ensure Snes9x is attached.", "Read Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             LabelSearchCount.Text = "Scan failed: Invalid memory read"

@@ -118,20 +118,19 @@ Public Class MemorySearcher
     ''' <summary>
     ''' "Unknown Value" first scan - store everything so we can compare next time.
     ''' </summary>
-    Public Function FirstScanUnknown() As Integer
+    Public Function FirstScanUnknown(dataSize As Integer) As Integer
         MatchingResults.Clear()
         Dim buffer = mem.ReadWRAM(0, &H20000)
         If buffer Is Nothing OrElse buffer.Length < &H20000 Then
             Return -1
         End If
 
-        ' For simplicity, store all single-byte values
         For offset As Integer = 0 To &H1FFFF
-            ' Stores all 131072 bytes. Baselines are single bytes whatever size the later scans
-            ' use.
+            ' Stores all 131072 offsets, each with its value at dataSize, so the next scans compare
+            ' values of the same size. The last few offsets read as 0 and those scans drop them.
             MatchingResults.Add(New ScanResult() With {
                 .Offset = offset,
-                .LastValue = buffer(offset)
+                .LastValue = ReadValueFromBuffer(buffer, offset, dataSize)
             })
         Next
 
@@ -143,8 +142,8 @@ Public Class MemorySearcher
     ''' </summary>
     Public Function NextScanExact(targetValue As UInteger, dataSize As Integer) As Integer
         Dim buffer = mem.ReadWRAM(0, &H20000)
-        ' Here a failed read returns 0 and leaves MatchingResults unchanged.
-        If buffer Is Nothing Then Return 0
+        ' A failed read returns -1, as the first scan does, and leaves MatchingResults unchanged.
+        If buffer Is Nothing Then Return -1
 
         Dim newResults As New List(Of ScanResult)
         Dim limit As Integer = &H20000 - dataSize
@@ -171,7 +170,7 @@ Public Class MemorySearcher
     ''' </summary>
     Public Function NextScanGreaterThan(dataSize As Integer) As Integer
         Dim buffer = mem.ReadWRAM(0, &H20000)
-        If buffer Is Nothing Then Return 0
+        If buffer Is Nothing Then Return -1
 
         Dim newResults As New List(Of ScanResult)
         Dim limit As Integer = &H20000 - dataSize
@@ -196,7 +195,7 @@ Public Class MemorySearcher
     ''' </summary>
     Public Function NextScanLessThanOrEqual(dataSize As Integer) As Integer
         Dim buffer = mem.ReadWRAM(0, &H20000)
-        If buffer Is Nothing Then Return 0
+        If buffer Is Nothing Then Return -1
 
         Dim newResults As New List(Of ScanResult)
         Dim limit As Integer = &H20000 - dataSize

@@ -32,7 +32,7 @@ Public Class CheatTests
             For Each badCode In {"7F0012 00", "", "7E0012", "7E0012 0G"}
                 Assert.Equal("Error: Invalid Code Format! Example format: 7E0012 00FF", Assert.Single(Add(editor, badCode)))
             Next
-            Assert.Equal({"7E0012 00FF | Lives | True", "7E1F000 0123 | Untitled Cheat | True", "7E0030 AB | Untitled Cheat | True"}, Rows(editor))
+            Assert.Equal({"7E0012 00FF | Lives | True", "1F000 0123 | Untitled Cheat | True", "7E0030 AB | Untitled Cheat | True"}, Rows(editor))
             Dim cheats = editor.GetUpdatedCheats()
             Assert.Equal({&H12, &H1F000, &H30}, cheats.Select(Function(c) c.Address))
             Assert.Equal(New Byte() {1, &H23}, cheats(1).Value)
@@ -50,22 +50,22 @@ Public Class CheatTests
                 editor.Show()
                 CheatList(editor).Items(1).Selected = True
                 Assert.Equal("7E0040 09", Box(editor, 0).Text)
-                Box(editor, 0).Text = "7E0041 0A"
+                Box(editor, 0).Text = "1F041 0A"
                 Press(editor, "Update")
-                Assert.Equal("7E0041 0A | Time | False", Rows(editor)(1))
+                Assert.Equal("1F041 0A | Time | False", Rows(editor)(1))
                 Assert.Equal("Export Complete: Cheats successfully exported to .cht file!", Press(editor, "Export Cheats", Enter(file))(1))
             End Using
             Assert.Equal({"cheats = 2", "", "cheat0_name = ""Lives""", "cheat0_code = ""7E0012 00FF""", "cheat0_enable = true", "",
-                          "cheat1_name = ""Time""", "cheat1_code = ""7E0041 0A""", "cheat1_enable = false", ""}, IO.File.ReadAllLines(file))
+                          "cheat1_name = ""Time""", "cheat1_code = ""1F041 0A""", "cheat1_enable = false", ""}, IO.File.ReadAllLines(file))
 
             Using editor As New CheatEntryForm(Nothing)
                 editor.Show()
                 Assert.Equal("Import Complete: Successfully imported 2 cheat(s) from .cht file!", Press(editor, "Import Cheats", Enter(file))(1))
-                Assert.Equal({"7E0012 00FF | Lives | True", "7E0041 0A | Time | False"}, Rows(editor))
-                Assert.Equal(&H41, editor.WorkingCheatList(1).Address)
+                Assert.Equal({"7E0012 00FF | Lives | True", "1F041 0A | Time | False"}, Rows(editor))
+                Assert.Equal(&H1F041, editor.WorkingCheatList(1).Address)
                 CheatList(editor).Items(0).Selected = True
                 Press(editor, "Delete")
-                Assert.Equal({"7E0041 0A | Time | False"}, Rows(editor))
+                Assert.Equal({"1F041 0A | Time | False"}, Rows(editor))
                 Press(editor, "Remove All", Sub(f) f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Yes").PerformClick())
                 Assert.Empty(Rows(editor))
             End Using

@@ -99,6 +99,16 @@ Public Class MemoryJobTests
             form.ButtonLessThan.PerformClick()
             Assert.StartsWith("Filtered (Less Than / Equal): ", form.LabelSearchCount.Text)
             Assert.Contains("7E0200          05          5", list.Items.Cast(Of String)())
+
+            form.RadioButton2.Checked = True
+            form.ButtonUnknownValue.PerformClick()
+            form.ButtonLessThan.PerformClick()
+            Assert.InRange(CInt(form.LabelSearchCount.Text.Split(" "c)(5)), &H20000 - 4, &H20000 - 1)
+            form.ButtonUnknownValue.PerformClick()
+            emulator.Probe.WriteWRAMByte(&H200, 6)
+            form.ButtonGreaterThan.PerformClick()
+            Assert.InRange(CInt(form.LabelSearchCount.Text.Split(" "c)(3)), 2, 4)
+            Assert.Contains(list.Items.Cast(Of String)(), Function(item) item.StartsWith("7E0200"))
         End Using
     End Sub
 End Class
