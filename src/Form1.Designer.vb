@@ -44,7 +44,7 @@ Partial Class Form1
         RadioButton2 = New RadioButton()
         RadioButton1 = New RadioButton()
         MenuStrip1 = New MenuStrip()
-        ToolStripMenuItem1 = New ToolStripMenuItem()
+        CheatsToolStripMenuItem = New ToolStripMenuItem()
         AboutToolStripMenuItem = New ToolStripMenuItem()
         CType(DataGridViewHex, ComponentModel.ISupportInitialize).BeginInit()
         GroupBoxDataSize.SuspendLayout()
@@ -226,18 +226,18 @@ Partial Class Form1
         ' MenuStrip1
         ' 
         MenuStrip1.ImageScalingSize = New Size(20, 20)
-        MenuStrip1.Items.AddRange(New ToolStripItem() {ToolStripMenuItem1, AboutToolStripMenuItem})
+        MenuStrip1.Items.AddRange(New ToolStripItem() {CheatsToolStripMenuItem, AboutToolStripMenuItem})
         MenuStrip1.Location = New Point(0, 0)
         MenuStrip1.Name = "MenuStrip1"
         MenuStrip1.Size = New Size(1176, 28)
         MenuStrip1.TabIndex = 15
         MenuStrip1.Text = "MenuStrip1"
         ' 
-        ' ToolStripMenuItem1
+        ' CheatsToolStripMenuItem
         ' 
-        ToolStripMenuItem1.Name = "ToolStripMenuItem1"
-        ToolStripMenuItem1.Size = New Size(14, 24)
-        ToolStripMenuItem1.Text = "Cheats"
+        CheatsToolStripMenuItem.Name = "CheatsToolStripMenuItem"
+        CheatsToolStripMenuItem.Size = New Size(14, 24)
+        CheatsToolStripMenuItem.Text = "Cheats"
         ' 
         ' AboutToolStripMenuItem
         ' 
@@ -300,6 +300,6 @@ Partial Class Form1
     Friend WithEvents RadioButton2 As RadioButton
     Friend WithEvents RadioButton1 As RadioButton
     Friend WithEvents MenuStrip1 As MenuStrip
-    Friend WithEvents ToolStripMenuItem1 As ToolStripMenuItem
+    Friend WithEvents CheatsToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents AboutToolStripMenuItem As ToolStripMenuItem
 End Class

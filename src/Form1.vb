@@ -658,7 +658,7 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub ToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem1.Click
+    Private Sub CheatsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles CheatsToolStripMenuItem.Click
         Using editor As New CheatEntryForm(cheats)
             ' Cancel leaves the list as it was.
             If editor.ShowDialog(Me) = DialogResult.OK Then cheats = editor.GetUpdatedCheats()

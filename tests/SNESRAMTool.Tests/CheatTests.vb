@@ -78,7 +78,7 @@ Public Class CheatTests
     Public Sub EnabledCheatsAreForcedIntoTheWorkRamAndDisabledOnesAreNot()
         Using emulator As New Emulator(), form = AttachedForm1()
             Dim ram = emulator.Probe.ReadWRAM(0, &H400)
-            Dim editCheats = Sub(edit As Action(Of Form)) Modals(Sub() form.ToolStripMenuItem1.PerformClick(), edit)
+            Dim editCheats = Sub(edit As Action(Of Form)) Modals(Sub() form.CheatsToolStripMenuItem.PerformClick(), edit)
             editCheats(Sub(editor)
                            Add(editor, "7E0300 5A5B")
                            Add(editor, "7E0310 77")
