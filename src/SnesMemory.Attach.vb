@@ -1,7 +1,7 @@
 Partial Public Class SnesMemory
 
     ' -----------------------------------------------------------------------
-    ' 2) Attach by process id
+    ' Attach by process id
     ' -----------------------------------------------------------------------
     Public Function AttachById(pid As Integer) As Boolean
         ' A handle held from an earlier attach is closed first.
@@ -20,7 +20,7 @@ Partial Public Class SnesMemory
     End Function
 
     ' -----------------------------------------------------------------------
-    ' 3) Attach state
+    ' Attach state
     ' -----------------------------------------------------------------------
     Public ReadOnly Property IsAttached As Boolean
         Get

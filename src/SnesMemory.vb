@@ -5,7 +5,7 @@ Imports System.Runtime.InteropServices
 Partial Public Class SnesMemory
 
     ' -----------------------------------------------------------------------
-    ' 0) Win32 API calls for reading/writing external process memory
+    ' Win32 API calls for reading/writing external process memory
     ' -----------------------------------------------------------------------
     <DllImport("kernel32.dll", SetLastError:=True)>
     Private Shared Function OpenProcess(
@@ -59,7 +59,7 @@ Partial Public Class SnesMemory
     Public Property WramBaseAddress As IntPtr = IntPtr.Zero
 
     ' -----------------------------------------------------------------------
-    ' 1) Attach methods
+    ' Attach methods
     ' -----------------------------------------------------------------------
     Public Function Attach(processName As String) As Boolean
         ' Strip out ".exe" if present
@@ -77,7 +77,7 @@ Partial Public Class SnesMemory
     End Function
 
     ' -----------------------------------------------------------------------
-    ' 4) Reading from SNES WRAM
+    ' Reading from SNES WRAM
     ' -----------------------------------------------------------------------
     Public Function ReadWRAM(snesOffset As Integer, size As Integer) As Byte()
         If Not IsAttached Then Return Nothing
@@ -110,7 +110,7 @@ Partial Public Class SnesMemory
     End Function
 
     ' -----------------------------------------------------------------------
-    ' 5) Writing to SNES WRAM
+    ' Writing to SNES WRAM
     ' -----------------------------------------------------------------------
     Public Sub WriteWRAMByte(snesOffset As Integer, val As Byte)
         If Not IsAttached Then Return
