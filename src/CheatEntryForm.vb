@@ -57,16 +57,16 @@ Public Class CheatEntryForm
 
         Dim btnX As Integer = 490
         Dim btnY As Integer = 12
-        Dim step_vert As Integer = 35
+        Dim btnSpacing As Integer = 35
 
         btnAdd = CreateButton("Add", btnX, btnY)
-        btnUpdate = CreateButton("Update", btnX, btnY + step_vert)
-        btnClear = CreateButton("Clear", btnX, btnY + step_vert * 2)
-        btnDelete = CreateButton("Delete", btnX, btnY + step_vert * 3)
-        btnRemoveAll = CreateButton("Remove All", btnX, btnY + step_vert * 4)
-        btnExport = CreateButton("Export Cheats", btnX, btnY + step_vert * 5)
-        btnImport = CreateButton("Import Cheats", btnX, btnY + step_vert * 6)
-        btnSearchDatabase = CreateButton("Search", btnX, btnY + step_vert * 7)
+        btnUpdate = CreateButton("Update", btnX, btnY + btnSpacing)
+        btnClear = CreateButton("Clear", btnX, btnY + btnSpacing * 2)
+        btnDelete = CreateButton("Delete", btnX, btnY + btnSpacing * 3)
+        btnRemoveAll = CreateButton("Remove All", btnX, btnY + btnSpacing * 4)
+        btnExport = CreateButton("Export Cheats", btnX, btnY + btnSpacing * 5)
+        btnImport = CreateButton("Import Cheats", btnX, btnY + btnSpacing * 6)
+        btnSearchDatabase = CreateButton("Search", btnX, btnY + btnSpacing * 7)
         btnSearchDatabase.Size = New System.Drawing.Size(110, 28)
 
         lblCode = New System.Windows.Forms.Label()
@@ -167,16 +167,16 @@ Public Class CheatEntryForm
                 Return False
             End If
 
-            Dim trimmedAddr As UInteger
-            If Not UInteger.TryParse(addrStr, Globalization.NumberStyles.HexNumber, Nothing, trimmedAddr) Then Return False
+            Dim rawAddr As UInteger
+            If Not UInteger.TryParse(addrStr, Globalization.NumberStyles.HexNumber, Nothing, rawAddr) Then Return False
 
             ' Work-RAM addresses are stored as offsets from bank 7E. With bank byte 7E only the
             ' low 16 bits are kept (7E0012 becomes 0x0012). A bare offset below 0x20000 is kept as
             ' is (1F000 becomes 0x1F000). Anything else, including 7F0012, is rejected.
-            If (trimmedAddr And &HFF0000UI) = &H7E0000UI Then
-                addr = CInt(trimmedAddr And &HFFFFUI)
-            ElseIf trimmedAddr < &H20000UI Then
-                addr = CInt(trimmedAddr)
+            If (rawAddr And &HFF0000UI) = &H7E0000UI Then
+                addr = CInt(rawAddr And &HFFFFUI)
+            ElseIf rawAddr < &H20000UI Then
+                addr = CInt(rawAddr)
             Else
                 Return False
             End If
