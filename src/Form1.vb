@@ -1,5 +1,3 @@
-Imports SNES_RAM_Tool.SnesMemory
-
 ''' <summary>
 ''' Main window: a 16-column hex view of the emulator's work RAM plus a value scanner. Grid column 0
 ''' is the address, 1–16 are bytes and 17 is ASCII, so a byte's WRAM offset is always row * 16 +
@@ -214,8 +212,8 @@ Public Class Form1
         DataGridViewHex.Columns("Addr").Width = 90
         DataGridViewHex.Columns("Addr").DefaultCellStyle.BackColor = Color.FromArgb(240, 240, 240)
         DataGridViewHex.Columns("Addr").DefaultCellStyle.ForeColor = Color.DarkBlue
-        For wi As Integer = 0 To 15
-            Dim header As String = wi.ToString("X2")
+        For c As Integer = 0 To 15
+            Dim header As String = c.ToString("X2")
             DataGridViewHex.Columns.Add(header, header)
             DataGridViewHex.Columns(header).Width = 32
             DataGridViewHex.Columns(header).ReadOnly = False
