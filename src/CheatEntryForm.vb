@@ -201,6 +201,13 @@ Public Class CheatEntryForm
         End Try
     End Function
 
+    Private Function FormatCode(addr As Integer, val As Byte()) As String
+        ' The stored code is rebuilt from the parsed values. BitConverter gives "00-FF" and the
+        ' dashes are removed, so "7e0012-00ff" is saved as "7E0012 00FF". An offset of &H10000 or
+        ' more keeps the bare form that ParseCodeInput reads back, so "1f000 5" is saved as "1F000 05".
+        Return If(addr < &H10000, "7E" & addr.ToString("X4"), addr.ToString("X5")) & " " & BitConverter.ToString(val).Replace("-", "")
+    End Function
+
     Private Sub AddClicked(sender As Object, e As EventArgs)
         Dim parsedAddr As Integer
         Dim parsedVal() As Byte = Nothing
@@ -210,10 +217,7 @@ Public Class CheatEntryForm
             Return
         End If
 
-        ' The stored code is rebuilt from the parsed values. BitConverter gives "00-FF" and the
-        ' dashes are removed, so "7e0012-00ff" is saved as "7E0012 00FF". An offset of &H10000 or
-        ' more keeps the bare form that ParseCodeInput reads back, so "1f000 5" is saved as "1F000 05".
-        Dim displayCode As String = If(parsedAddr < &H10000, "7E" & parsedAddr.ToString("X4"), parsedAddr.ToString("X5")) & " " & BitConverter.ToString(parsedVal).Replace("-", "")
+        Dim displayCode As String = FormatCode(parsedAddr, parsedVal)
         Dim displayName As String = If(String.IsNullOrWhiteSpace(txtDesc.Text), "Untitled Cheat", txtDesc.Text)
 
         Dim newCheat As New CheatCode()
@@ -239,7 +243,7 @@ Public Class CheatEntryForm
                 Return
             End If
 
-            Dim displayCode As String = If(targetAddr < &H10000, "7E" & targetAddr.ToString("X4"), targetAddr.ToString("X5")) & " " & BitConverter.ToString(targetVal).Replace("-", "")
+            Dim displayCode As String = FormatCode(targetAddr, targetVal)
 
             Dim idx As Integer = lvCheats.SelectedIndices(0)
             WorkingCheatList(idx).Name = If(String.IsNullOrWhiteSpace(txtDesc.Text), "Untitled Cheat", txtDesc.Text)
